@@ -230,7 +230,7 @@ Partial Class EMR_DoctorHome
             _GenFun.ConvertToTime(paramData.Item("StopFrom"), _stopfrom, "hh:mm tt")
             _GenFun.ConvertToTime(paramData.Item("StopTo"), _swopTo, "hh:mm tt")
 
-            iResult = _OpConsultBLL.StopConsultation(paramData.Item("Status"), paramData.Item("docode"), paramData.Item("Remarks").Replace("'", "''"), _stopfrom, _swopTo)
+            iResult = _OpConsultBLL.StopConsultation(paramData.Item("Status"), paramData.Item("docode"), paramData.Item("Remarks"), _stopfrom, _swopTo)
 
             Return iResult
         Catch ex As Exception

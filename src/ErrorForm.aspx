@@ -1,0 +1,5 @@
+<%@ Page Language="VB" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<body><p><%= HttpUtility.HtmlEncode(Request.QueryString("Message")) %></p></body>
+</html>
