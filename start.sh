@@ -1,6 +1,5 @@
 #!/usr/bin/env bash
-# Starts PostgreSQL (127.0.0.1:5433), fastcgi-mono-server4 (127.0.0.1:9000) and nginx (127.0.0.1:8080) in the
-# background. Run again, it restarts the site; the database keeps its rows.
+# Starts PostgreSQL, fastcgi-mono-server4 (port 9000) and nginx in the background. Run again, it restarts the site.
 set -euo pipefail
 root=$(cd "$(dirname "$0")" && pwd)
 run=$root/.run

@@ -62,7 +62,12 @@ Public Class ConsultationTests
         Dim sCasualty As String = Site.NewDoctor("CASUALTY_YN = 'Y'")
         Dim sSameUser As String = Site.NewCode("U")
         Site.Sql("INSERT INTO USER_MASTER VALUES ($1, $2)", sSameUser, sCasualty)
-        Dim Change = Function(oVisit As (PtNo As String, VisitNo As String), sUserCode As String) New Site().ParamData("ChangePtDoctor", "PT_No", oVisit.PtNo, "Visit_No", oVisit.VisitNo, "Doc_Code", sCasualty, "UserCode", sUserCode)
+        ' The session's codes count, not the posted ones.
+        Dim Change = Function(oVisit As (PtNo As String, VisitNo As String), sUserCode As String)
+                         Dim oSite As New Site
+                         oSite.SignIn(sUserCode, sCasualty)
+                         Return oSite.ParamData("ChangePtDoctor", "PT_No", oVisit.PtNo, "Visit_No", oVisit.VisitNo, "Doc_Code", "D1", "UserCode", "U1")
+                     End Function
         Assert.Equal("No default doctor set for user", Change(NewVisit(sCasualty), Site.NewCode("U")))
         Assert.Equal("Default doctor cannot be same as casualty Doctor", Change(NewVisit(sCasualty), sSameUser))
 

@@ -8,7 +8,7 @@ Imports Npgsql
 ' The tests share the hospital's settings row, so they run one at a time.
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>A browser with its session cookie on the site that start.sh runs, and the database behind it.</summary>
+''' <summary>A browser session on the site that start.sh runs, and its database.</summary>
 Public Class Site
     Private ReadOnly Client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer}) With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
 

@@ -2,7 +2,7 @@ Imports System.Configuration
 Imports Npgsql
 
 Namespace Cylaza.Mediware.CAS.Core
-    ''' <summary>Data access shared by the BLL classes. Values go in as positional parameters: $1, $2, ...</summary>
+    ''' <summary>Values go in as positional parameters: $1, $2, ...</summary>
     Friend NotInheritable Class DBHelper
         Private Shared Function Run(Of T)(ByVal sSql As String, ByVal oArgs() As Object, ByVal fnRun As Func(Of NpgsqlCommand, T)) As T
             Using oCon As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("EMR").ConnectionString), oCmd As New NpgsqlCommand(sSql, oCon)

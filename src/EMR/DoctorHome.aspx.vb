@@ -30,6 +30,7 @@ Partial Class EMR_DoctorHome
         Catch ex As Exception
             Dim _GenFunction As New GenFunction
             _GenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Return False
         End Try
         Return True
     End Function
@@ -118,6 +119,7 @@ Partial Class EMR_DoctorHome
             _EmpanelBLL.EmpanelledAdmissionCancel(_CancelDto)
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Return False
         End Try
 
         Return True
@@ -147,8 +149,8 @@ Partial Class EMR_DoctorHome
             Dim _DoctorBLL As New DoctorBLL
             Dim sPTno As String = paramData.Item("PT_No")
             Dim sVisitNo As String = paramData.Item("Visit_No")
-            Dim sCasualtyDOCode As String = paramData.Item("Doc_Code")
-            Dim sUserCode As String = paramData.Item("UserCode")
+            Dim sCasualtyDOCode As String = HttpContext.Current.Session("DoCode")
+            Dim sUserCode As String = HttpContext.Current.Session("UserCode")
             Dim dtDefaultdoctor As New DataTable
             Dim sDefaultdoctor As String = ""
             Dim sResult As String
