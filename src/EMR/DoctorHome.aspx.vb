@@ -51,7 +51,7 @@ Partial Class EMR_DoctorHome
             Dim sGenderAge As String = ""
             Dim sPtName As String = ""
             Dim sVisitNo As String = ""
-            Dim sDocession As String = ""
+            Dim sDocSession As String = ""
 
             _HospitalSettingsDto = _SettingBll.GetHospitalSettings()
             _DoctorSetDto = _SettingBll.GetDoctorSettings(HttpContext.Current.Session("DoCode"))
@@ -66,9 +66,9 @@ Partial Class EMR_DoctorHome
                     sTokenno = ""
                 End If
             End If
-            sDocession = oOutpatientBLL.GetVistDocSession(sPtNo, sVisitNo)
+            sDocSession = oOutpatientBLL.GetVistDocSession(sPtNo, sVisitNo)
 
-            sResult = oOutpatientBLL.SendTVDisplay(sPtNo, sPtName, sTokenno, sGenderAge, sDocession)
+            sResult = oOutpatientBLL.SendTVDisplay(sPtNo, sPtName, sTokenno, sGenderAge, sDocSession)
             If sResult <> "" Then
                 Return sResult
             Else
@@ -145,7 +145,7 @@ Partial Class EMR_DoctorHome
         Try
             Dim _OpConsultDto As New OpConsultDto
             Dim _OpConsultBLL As New OpConsultBLL
-            Dim _PatientBLL1 As New PatientBLL
+            Dim _PatientBLL As New PatientBLL
             Dim _DoctorBLL As New DoctorBLL
             Dim sPTno As String = paramData.Item("PT_No")
             Dim sVisitNo As String = paramData.Item("Visit_No")
@@ -170,15 +170,15 @@ Partial Class EMR_DoctorHome
                     Return "Default doctor cannot be same as casualty Doctor"
                 End If
 
-                If _PatientBLL1.CheckIfPatientVisitForDoctorToday(sPTno, sDefaultdoctor) Then
+                If _PatientBLL.CheckIfPatientVisitForDoctorToday(sPTno, sDefaultdoctor) Then
                     Return "Visit already generated for default doctor"
                 End If
 
-                If _PatientBLL1.CheckIfPatientConsolidatedBilled(sPTno, sCasualtyDOCode, sDefaultdoctor) Then
+                If _PatientBLL.CheckIfPatientConsolidatedBilled(sPTno, sCasualtyDOCode, sDefaultdoctor) Then
                     Return "Consolidate bill already generated, Change doctor is not permitted"
                 End If
 
-                sResult = _PatientBLL1.ChangePTDoctorFromCasualty(sPTno, sVisitNo, sCasualtyDOCode, sUserCode)
+                sResult = _PatientBLL.ChangePTDoctorFromCasualty(sPTno, sVisitNo, sCasualtyDOCode, sUserCode)
                 Return sResult
             Else
                 Return "Patient already consulted by doctor"
@@ -194,11 +194,11 @@ Partial Class EMR_DoctorHome
     <WebMethod()>
     Public Shared Function SetAsBeingSeen(ByVal Ptno As String, ByVal VisitNo As String) As String
         Dim _GenFun As New GenFunction
-        Dim iResult As String
+        Dim sResult As String
         Try
             Dim _OpConsultBLL As New OpConsultBLL
-            iResult = _OpConsultBLL.SetAsBeingSeen(Ptno, VisitNo)
-            Return iResult
+            sResult = _OpConsultBLL.SetAsBeingSeen(Ptno, VisitNo)
+            Return sResult
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Return False
@@ -224,17 +224,17 @@ Partial Class EMR_DoctorHome
     <WebMethod()>
     Public Shared Function StopConsultation(ByVal paramData As Dictionary(Of String, String)) As String
         Dim _GenFun As New GenFunction
-        Dim iResult As String
+        Dim sResult As String
         Dim _OpConsultBLL As New OpConsultBLL
         Dim _stopfrom As Date
-        Dim _swopTo As Date
+        Dim _stopTo As Date
         Try
             _GenFun.ConvertToTime(paramData.Item("StopFrom"), _stopfrom, "hh:mm tt")
-            _GenFun.ConvertToTime(paramData.Item("StopTo"), _swopTo, "hh:mm tt")
+            _GenFun.ConvertToTime(paramData.Item("StopTo"), _stopTo, "hh:mm tt")
 
-            iResult = _OpConsultBLL.StopConsultation(paramData.Item("Status"), paramData.Item("docode"), paramData.Item("Remarks"), _stopfrom, _swopTo)
+            sResult = _OpConsultBLL.StopConsultation(paramData.Item("Status"), paramData.Item("docode"), paramData.Item("Remarks"), _stopfrom, _stopTo)
 
-            Return iResult
+            Return sResult
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Return False
@@ -246,10 +246,10 @@ Partial Class EMR_DoctorHome
 
         Dim _OpConsultBLL As New OpConsultBLL
         Dim _GenFun As New GenFunction
-        Dim ires As String
+        Dim sResult As String
         Try
-            ires = _OpConsultBLL.BeingSeenVisitUpdate(paramData.Item("PTNo"), paramData.Item("DocCode"), paramData.Item("Visitno"))
-            Return ires
+            sResult = _OpConsultBLL.BeingSeenVisitUpdate(paramData.Item("PTNo"), paramData.Item("DocCode"), paramData.Item("Visitno"))
+            Return sResult
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Return False
@@ -346,8 +346,8 @@ Partial Class EMR_DoctorHome
                 GenFun.RunScript(Me, "$('.radclass').hide();", False)
             End If
             '****Check if casualty doc has stopped consultation****
-            Dim _OpconsulBLL As New OpConsultBLL
-            Dim sStopSlno As String = _OpconsulBLL.CheckStoppedConsultation(CType(Page.Master.FindControl("hdnDocCode"), HtmlInputHidden).Value)
+            Dim _OpConsultBLL As New OpConsultBLL
+            Dim sStopSlno As String = _OpConsultBLL.CheckStoppedConsultation(CType(Page.Master.FindControl("hdnDocCode"), HtmlInputHidden).Value)
             GenFun.RunScript(Me, "$('#DoctorContentPlaceHolder_hdnStopSlno').val('" & sStopSlno & "');", False)
             '****Check if casualty doc has stopped consultation****
         Catch ex As Exception
