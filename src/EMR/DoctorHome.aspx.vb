@@ -1,6 +1,5 @@
 Imports Cylaza.Mediware.CAS.Core
 Imports Cylaza.Mediware.CAS.Domain
-Imports System.Text
 Imports System.Web
 Imports System.Web.Services
 Imports System.Web.UI.HtmlControls
@@ -10,8 +9,6 @@ Partial Class EMR_DoctorHome
     <WebMethod()>
     Public Shared Function EmpanellledAdmit(ByVal paramData As Dictionary(Of String, String)) As Boolean
         Dim _OutPatientBLL As New OutPatientBLL
-        Dim dtOutPatient As New DataTable
-        Dim sbsql As New StringBuilder()
         Dim _GenFun As New GenFunction
         Dim _EmpanelledAdmitDto As New EmpanelledAdmitDto
         Try
@@ -85,9 +82,7 @@ Partial Class EMR_DoctorHome
     <WebMethod()>
     Public Shared Function EMR_ExtAdmissionSave(ByVal paramData As Dictionary(Of String, String)) As String
         Dim _ptBLL As New PatientBLL
-        Dim _dtPatientName As New DataTable
         Dim sResult As String
-        Dim sbsql As New StringBuilder()
         Dim _GenFun As New GenFunction
         Try
             Dim DtAdmit As Date
@@ -106,8 +101,6 @@ Partial Class EMR_DoctorHome
     <WebMethod()>
     Public Shared Function ExternalAdmisionCancel(ByVal paramData As Dictionary(Of String, String)) As Boolean
         Dim _EmpanelBLL As New OutPatientBLL
-        Dim dtEmpanel As New DataTable
-        Dim sbsql As New StringBuilder()
         Dim _GenFun As New GenFunction
         Dim _CancelDto As New ExternalAdmissionCancel
         Try
@@ -128,9 +121,7 @@ Partial Class EMR_DoctorHome
     <WebMethod()>
     Public Shared Function EMR_CheckRefrerrd(ByVal paramData As Dictionary(Of String, String)) As String
         Dim _ptBLL As New PatientBLL
-        Dim _dtPatientName As New DataTable
         Dim sResult As String
-        Dim sbsql As New StringBuilder()
         Try
             sResult = _ptBLL.PatientCheckReferred(paramData.Item("Doc_Code"), paramData.Item("PT_No"), paramData.Item("Visit_Date"))
             Return sResult
